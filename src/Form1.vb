@@ -32,8 +32,6 @@ Public Class Form1
                 End While
                 ' Both must close before the moves, which fail on open files; the writer would also be
                 ' unflushed.
-                mySR.Close()
-                myFile.Close()
             End Using
             File.Move("C:\fp\datadir\WSTN\focalpoint.config.xml", "C:\fp\datadir\WSTN\focalpoint.config_bak.xml")
             File.Move("C:\fp\datadir\WSTN\focalpoint.config.xml_temp", "C:\fp\datadir\WSTN\focalpoint.config.xml")
